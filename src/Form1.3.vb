@@ -645,6 +645,13 @@ Partial Public Class Form1
         ' renamed to match.
         dt.Columns(0).ColumnName = "Path and File Name"
 
+        ' Names read from Excel are joined to the folder chosen under "Use folder:".
+        If optUseFolderLoadList.Checked Then
+            For Each dr As DataRow In dt.Rows
+                dr(0) = clsUtil.Path_FixTrailingSeparator(txtUseFolderListTab.Text, "") & dr(0)
+            Next
+        End If
+
         If optDuplicatesYes.Checked = False Then 'remove duplicates
             ' ToTable(True, ...) keeps only distinct values of that column, e.g. rows A, B, A
             ' become A, B. When duplicates are allowed the table is passed on as read.

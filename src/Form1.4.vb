@@ -105,6 +105,27 @@ Partial Public Class Form1
         ResetsInterface()
     End Sub
 
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+
+        ToolStripStatusLabel1.Text = "Please wait!"
+        ToolStripStatusLabel1.ForeColor = Color.White
+        ToolStripStatusLabel1.BackColor = Color.Red
+        Application.DoEvents()
+
+        If UserDGV1_BatchResults.DataGridView1.RowCount > 0 Then
+            DisableInterface()
+            btnExit.Enabled = True
+            btnExit.Text = "Cancel"
+            m_cDGV_to_XLS.WriteDataGridViewToXLS_COM(UserDGV1_BatchResults.DataGridView1, Nothing)
+            EnableInterface()
+
+        Else
+            MsgBox("There is nothing to export!")
+        End If
+
+        ResetsInterface()
+    End Sub
+
     Private Sub PrintOrConvertSearchFolders()
 
         ' The tab is matched by its caption. Renaming the "Print" tab stops spooling. Nothing is
