@@ -24,6 +24,7 @@ Public Class Harness
     Public ReadOnly Form As Form1
     Private WithEvents m_oTimer As New Timer With {.Interval = 50}
     Private m_oUstation As Process
+    Private ReadOnly m_oAnswering As New HashSet(Of Form)
 
     Public Sub New(Optional ByVal bOpenForm As Boolean = True, Optional ByVal sUserFolder As String = Nothing)
         Directory.CreateDirectory(Folder)
@@ -35,9 +36,20 @@ Public Class Harness
         m_oTimer.Start()
         If bOpenForm Then
             Form = New Form1
-            Form.Show()
-            Application.DoEvents()
+            Show(Form)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows the form as the program does; its splash, modal on its own thread, holds the form's
+    ''' input until it closes itself.
+    ''' </summary>
+    Public Shared Sub Show(ByVal f As Form1)
+        f.Show()
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop While Application.OpenForms.OfType(Of frmSplashScreen).Any
     End Sub
 
     ''' <summary>
@@ -95,10 +107,12 @@ Public Class Harness
 
     Private Sub m_oTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_oTimer.Tick
         For Each oForm As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If oForm Is Form OrElse Not oForm.Visible OrElse TypeOf oForm Is frmSplashScreen Then Continue For
-            Dim sText As String = If(TryCast(GetPrivate(oForm, "msgbox_text"), String), oForm.Text)
-            Messages.Add(sText)
+            ' A dialog being answered can open another (a message), which a nested tick answers.
+            If oForm Is Form OrElse Not oForm.Visible OrElse TypeOf oForm Is frmSplashScreen OrElse m_oAnswering.Contains(oForm) Then Continue For
+            Messages.Add(If(TryCast(GetPrivate(oForm, "msgbox_text"), String), oForm.Text))
+            m_oAnswering.Add(oForm)
             If OnDialog Is Nothing OrElse Not OnDialog(oForm) Then oForm.DialogResult = DialogResult.Cancel
+            m_oAnswering.Remove(oForm)
         Next
         If OnTick IsNot Nothing Then OnTick()
     End Sub
