@@ -60,6 +60,8 @@ Partial Public Class Form1
 
             Dim dgvCellStyle1 As New DataGridViewCellStyle
             dgvCellStyle1.SelectionBackColor = Color.SkyBlue
+            ' Mono's link cells paint with the default cell style's Font and throw when it is unset.
+            dgvCellStyle1.Font = UserDGV_DragDrop.DataGridView1.Font
 
             'Files drop down
             Dim dvgColumn11 As New DataGridViewLinkColumn
