@@ -75,7 +75,7 @@ Partial Public Class Form1
 
     Private Sub ShowSplash()
         Dim dlg As New frmSplashScreen
-        dlg.ShowDialog()
+        dlg.Show()
     End Sub
 
 End Class

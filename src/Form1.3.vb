@@ -20,10 +20,9 @@ Partial Public Class Form1
 
             txtNumberCopies.Text = "1"
 
-            ' The splash runs on its own thread so it can be shown while the rest of the load
-            ' continues on the UI thread.
-            Dim thdSplash As New System.Threading.Thread(AddressOf ShowSplash)
-            thdSplash.Start()
+            ' The splash is shown modeless on the UI thread, so the rest of the load continues while
+            ' it shows; a second UI thread crashes Mono's X11 WinForms now and then.
+            Call ShowSplash()
 
             ToolTip1.SetToolTip(Me.Image1, "Click here to visit our web site and explore more software!")
 

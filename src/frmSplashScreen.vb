@@ -24,7 +24,7 @@ Public Class frmSplashScreen
 
     Private Sub tmrClose_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrClose.Tick
         tmrClose.Stop()
-        DialogResult = DialogResult.OK
+        Close()
     End Sub
 
 End Class
