@@ -133,9 +133,11 @@ Partial Public Class Form1
             .BeginUpdate()
             .Items.Clear()
             ' PrinterSettings.IsValid is False for a name that is not an installed printer, and
-            ' then the media list stays empty.
-            m_oPrinterSettings.PrinterName = lstPlotDevices.Text
-            If m_oPrinterSettings.IsValid Then
+            ' then the media list stays empty. Under Mono, setting PrinterName to a name CUPS does
+            ' not know throws, so only an installed printer's name is set.
+            Dim bInstalled As Boolean = PrinterSettings.InstalledPrinters.Cast(Of String).Contains(lstPlotDevices.Text)
+            If bInstalled Then m_oPrinterSettings.PrinterName = lstPlotDevices.Text
+            If bInstalled AndAlso m_oPrinterSettings.IsValid Then
                 Dim oPaperSize As PaperSize
                 For Each oPaperSize In m_oPrinterSettings.PaperSizes
                     m_oPaperSize = oPaperSize
@@ -161,7 +163,8 @@ Partial Public Class Form1
 
         Dim oPaperSize As PaperSize
 
-        If Len(lstMediaSizes.Text) > 0 Then
+        ' Mono's PaperSizes throws for a printer that is not valid.
+        If Len(lstMediaSizes.Text) > 0 AndAlso m_oPrinterSettings.IsValid Then
             For Each oPaperSize In m_oPrinterSettings.PaperSizes
                 m_oPaperSize = oPaperSize
                 If lstMediaSizes.Text = m_oPaperSize.PaperName Then
