@@ -40,6 +40,7 @@ Public Class BaseTests
             ' The folder browser opens on the folder in the box; OK takes it.
             h.OnDialog = Function(oForm) Harness.GetPrivate(h.Form.FolderBrowserDialog1, "form") Is oForm AndAlso SetResult(oForm, DialogResult.OK)
             Dim dgv As DataGridView = h.Form.UserDGV1_SearchFolders.DataGridView1
+            h.Form.TabFileSelection.SelectTab(2)
             Dim Listed = Function() (From oRow As DataGridViewRow In dgv.Rows Select Path.GetFullPath(CStr(oRow.Cells(0).Value))).ToArray
 
             h.Form.txtSelectFolder_SearchFoldersTab.Text = Path.Combine(h.Folder, "tree")
@@ -62,11 +63,15 @@ Public Class BaseTests
     Public Sub SelectFilesAddsTheChosenFiles()
         Using h As New Harness
             Dim asFiles() As String = {h.WriteFile("a.dgn"), h.WriteFile("b.dgn")}
+            ' The file dialog opens in the folder in the box; the two names are typed and opened.
+            h.Form.txtSelectFiles_SearchFoldersTab.Text = h.Folder
             h.OnDialog = Function(oForm)
                              If Harness.GetPrivate(h.Form.OpenFileDialog1, "form") IsNot oForm Then Return False
-                             h.Form.OpenFileDialog1.GetType.BaseType.GetField("fileNames", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(h.Form.OpenFileDialog1, asFiles)
-                             Return SetResult(oForm, DialogResult.OK)
+                             CType(Harness.GetPrivate(h.Form.OpenFileDialog1, "fileNameComboBox"), ComboBox).Text = """a.dgn"" ""b.dgn"""
+                             CType(Harness.GetPrivate(h.Form.OpenFileDialog1, "openSaveButton"), Button).PerformClick()
+                             Return True
                          End Function
+            h.Form.TabFileSelection.SelectTab(2)
             h.Form.btnSelectFiles_SearchFoldersTab.PerformClick()
             Dim dgv As DataGridView = h.Form.UserDGV1_SearchFolders.DataGridView1
             Assert.Equal(asFiles, (From oRow As DataGridViewRow In dgv.Rows Select CStr(oRow.Cells(0).Value)).ToArray)

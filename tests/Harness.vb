@@ -41,15 +41,11 @@ Public Class Harness
     End Sub
 
     ''' <summary>
-    ''' Shows the form as the program does; its splash, modal on its own thread, holds the form's
-    ''' input until it closes itself.
+    ''' Shows the form as the program does.
     ''' </summary>
     Public Shared Sub Show(ByVal f As Form1)
         f.Show()
-        Do
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop While Application.OpenForms.OfType(Of frmSplashScreen).Any
+        Application.DoEvents()
     End Sub
 
     ''' <summary>
@@ -108,7 +104,7 @@ Public Class Harness
     Private Sub m_oTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_oTimer.Tick
         For Each oForm As Form In Application.OpenForms.Cast(Of Form).ToArray
             ' A dialog being answered can open another (a message), which a nested tick answers.
-            If oForm Is Form OrElse Not oForm.Visible OrElse TypeOf oForm Is frmSplashScreen OrElse m_oAnswering.Contains(oForm) Then Continue For
+            If TypeOf oForm Is Form1 OrElse Not oForm.Visible OrElse TypeOf oForm Is frmSplashScreen OrElse m_oAnswering.Contains(oForm) Then Continue For
             Messages.Add(If(TryCast(GetPrivate(oForm, "msgbox_text"), String), oForm.Text))
             m_oAnswering.Add(oForm)
             If OnDialog Is Nothing OrElse Not OnDialog(oForm) Then oForm.DialogResult = DialogResult.Cancel

@@ -49,12 +49,16 @@ Public Class TrialTests
     <InlineData("AAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAA")>
     Public Sub AWrongKeyIsRefused(ByVal sKey As String)
         Using h As New Harness
+            Dim bTyped As Boolean = False
+            ' The key is typed and Register clicked from the dialog's own loop; the dialog is then
+            ' closed once its message has been answered.
             h.OnDialog = Function(oForm)
                              Dim oDialog As tfr = TryCast(oForm, tfr)
-                             If oDialog Is Nothing Then Return False
+                             If oDialog Is Nothing OrElse bTyped Then Return False
+                             bTyped = True
                              oDialog.txtKey.Text = sKey
-                             oDialog.btnRegister.PerformClick()
-                             Return False
+                             oDialog.BeginInvoke(New MethodInvoker(AddressOf oDialog.btnRegister.PerformClick))
+                             Return True
                          End Function
             h.Form.btnr.PerformClick()
             Assert.Contains("This registration key is not valid for this PC.", h.Messages)
