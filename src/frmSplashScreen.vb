@@ -23,8 +23,8 @@ Public Class frmSplashScreen
     End Sub
 
     Private Sub tmrClose_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrClose.Tick
-        tmrClose.Stop()
-        Close()
+        ' While another form is modal, Mono leaves this one open: it is closed on a later tick.
+        If Visible Then Close() Else tmrClose.Stop()
     End Sub
 
 End Class
