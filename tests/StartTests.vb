@@ -1,11 +1,27 @@
 Public Class StartTests
 
     <Fact>
-    Public Sub MainWindowOpensWithTheRegistrationDialogWhileUnregistered()
-        Using h As New Harness
-            Assert.Contains(h.Messages, Function(s) s = "Register")
-            Assert.True(h.Form.btnr.Visible)
-            Assert.Equal("Ready", h.Form.ToolStripStatusLabel1.Text)
+    Public Sub MainWindowOpensWithTheRegistrationDialogAndTheSplashClosesItself()
+        Using h As New Harness(False)
+            ' The registration dialog is left open past the splash's two seconds, as a user reading it.
+            Dim dOpened As Date = Date.MaxValue
+            h.OnDialog = Function(oForm)
+                             If dOpened = Date.MaxValue Then dOpened = Now
+                             Return Now < dOpened.AddSeconds(2.5)
+                         End Function
+            Using f As New Form1
+                Harness.Show(f)
+                Assert.Equal({"Register"}, h.Messages.Distinct)
+                Assert.True(f.btnr.Visible)
+                Assert.Equal("Ready", f.ToolStripStatusLabel1.Text)
+                Dim dUntil As Date = Now.AddSeconds(3)
+                Do While Application.OpenForms.OfType(Of frmSplashScreen).Any And Now < dUntil
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
+                Assert.Empty(Application.OpenForms.OfType(Of frmSplashScreen))
+                f.Close()
+            End Using
         End Using
     End Sub
 
