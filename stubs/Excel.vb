@@ -35,10 +35,7 @@ Namespace Excel
             End Get
         End Property
 
-        Public Property Visible As Boolean
-            Get
-                Return True
-            End Get
+        Public WriteOnly Property Visible As Boolean
             Set(ByVal value As Boolean)
                 If Not value Then Exit Property
                 For Each oWorkbook As Workbook In Workbooks.m_oList
