@@ -9,17 +9,20 @@ Public Class StartTests
                              If dOpened = Date.MaxValue Then dOpened = Now
                              Return Now < dOpened.AddSeconds(2.5)
                          End Function
+            ' Splashes of earlier tests stay open where their threads no longer run a message loop.
+            Dim aEarlier() As frmSplashScreen = Application.OpenForms.OfType(Of frmSplashScreen).ToArray
+            Dim Splashes = Function() Application.OpenForms.OfType(Of frmSplashScreen).Except(aEarlier)
             Using f As New Form1
                 Harness.Show(f)
                 Assert.Equal({"Register"}, h.Messages.Distinct)
                 Assert.True(f.btnr.Visible)
                 Assert.Equal("Ready", f.ToolStripStatusLabel1.Text)
                 Dim dUntil As Date = Now.AddSeconds(3)
-                Do While Application.OpenForms.OfType(Of frmSplashScreen).Any And Now < dUntil
+                Do While Splashes().Any And Now < dUntil
                     Application.DoEvents()
                     Threading.Thread.Sleep(20)
                 Loop
-                Assert.Empty(Application.OpenForms.OfType(Of frmSplashScreen))
+                Assert.Empty(Splashes())
                 f.Close()
             End Using
         End Using
