@@ -119,7 +119,10 @@ Public Class Harness
             Form.Dispose()
         End If
         m_oTimer.Stop()
-        If m_oUstation IsNot Nothing Then m_oUstation.Kill()
+        If m_oUstation IsNot Nothing Then
+            m_oUstation.Kill()
+            m_oUstation.WaitForExit()
+        End If
     End Sub
 
 End Class
