@@ -42,10 +42,10 @@ Public Class FormFoundExelFiles
 
         ' The form is hidden, not closed, so the caller can still read Tag. Cancel leaves Tag
         ' unchanged.
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class
