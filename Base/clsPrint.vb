@@ -13,11 +13,11 @@ Public Class clsPrint
     End Sub
 
     ''' <summary>
-    ''' Creates a new empty file in sPath whose name is sPattern with its "*" made unique, and returns
-    ''' that name without the folder.
+    ''' Creates a new empty spliced plot file (.plt) in sPath whose name is sPattern with its "*" made
+    ''' unique, and returns that name without the folder.
     ''' </summary>
     Public Shared Function CreateUniqueFile(ByVal sPath As String, ByVal sPattern As String) As String
-        Dim sName As String = sPattern.Replace("*", Guid.NewGuid.ToString("N"))
+        Dim sName As String = sPattern.Replace("*", Guid.NewGuid.ToString("N")) & ".plt"
         System.IO.File.Create(clsUtil.Path_FixTrailingSeparator(sPath, "") & sName).Close()
         Return sName
     End Function

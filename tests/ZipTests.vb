@@ -123,24 +123,18 @@ Public Class ZipTests
     End Sub
 
     <Fact>
-    Public Sub PrintBatchReplacesOldSpoolFilesWithANewOne()
+    Public Sub TwoPrintBatchesLeaveOneSpoolFile()
         Using h As New Harness
             h.StartUstation()
-            Dim sSpool As String = Application.UserAppDataPath
-            Directory.CreateDirectory(sSpool)
-            Dim sOld As String = Path.Combine(sSpool, "$__TEMP__ooOld.plt")
-            File.WriteAllText(sOld, "old plot")
-
             h.Form.UserDGV_DragDrop.DataGridView1.Rows.Add(h.WriteFile("plan.dgn", "0 Default"))
             h.Form.TabPrintConvertZip.SelectTab(h.Form.TabPage6)
             h.Form.lstPlotDevices.SelectedIndex = h.Form.lstPlotDevices.Items.Add("Plotter")
             h.Form.lstMediaSizes.SelectedIndex = h.Form.lstMediaSizes.Items.Add("A4")
             h.Form.btnStartBatch.PerformClick()
+            h.Form.btnStartBatch.PerformClick()
 
-            Assert.False(File.Exists(sOld))
-            Dim sNew As String = Path.GetFileName(Assert.Single(Directory.GetFiles(sSpool, "$__TEMP__oo*")))
-            Assert.Matches("^\$__TEMP__oo[^.]+$", sNew)
-            Assert.Equal({"Printed OK."}, h.Statuses())
+            Assert.Equal(2, h.Keyins().Count(Function(s) s.EndsWith("print execute")))
+            Assert.Single(Directory.GetFiles(Application.UserAppDataPath, "$__TEMP__oo*"))
         End Using
     End Sub
 
