@@ -53,7 +53,8 @@ Public Class tfr
     End Sub
 
     ''' <summary>
-    ''' True when sKey is the vendor's signature of this PC's name.
+    ''' True when sKey is the vendor's signature of this PC's name. An empty key makes Mono's VerifyData
+    ''' throw IndexOutOfRangeException; it is refused like any wrong key.
     ''' </summary>
     Friend Shared Function KeyFitsThisPC(ByVal sKey As String) As Boolean
         Try
@@ -61,7 +62,8 @@ Public Class tfr
                 oRsa.FromXmlString(VENDOR_PUBLIC_KEY)
                 Return oRsa.VerifyData(System.Text.Encoding.UTF8.GetBytes(Environment.MachineName.ToUpperInvariant), "SHA256", Convert.FromBase64String(sKey.Trim))
             End Using
-        Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is CryptographicException
+        Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is CryptographicException _
+                                   OrElse TypeOf ex Is IndexOutOfRangeException
             Return False
         End Try
     End Function
