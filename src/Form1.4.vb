@@ -411,11 +411,13 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Caller must be a Control, or CType throws. The brush and graphics are created on every paint
-    ''' and disposed at the end.
+    ''' of an area that is not empty and disposed at the end.
     ''' </summary>
     Sub DrawGradient(ByVal UpperColor As Color, ByVal LowerColor As Color, ByVal Caller As Object)
         ' Declare A LinearGradientBrush
         Dim Ctrl As Control = CType(Caller, Control)
+        ' A minimized or fully shrunk control has nothing to paint, and the brush throws on an empty rectangle.
+        If Ctrl.DisplayRectangle.Width = 0 OrElse Ctrl.DisplayRectangle.Height = 0 Then Exit Sub
 
         Dim G As New System.Drawing.Drawing2D.LinearGradientBrush(Ctrl.DisplayRectangle, UpperColor, LowerColor, Drawing2D.LinearGradientMode.Vertical)
         ' Create An Instance Of The Form's Graphics Object

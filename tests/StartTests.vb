@@ -28,4 +28,12 @@ Public Class StartTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheGradientOfAWindowWithNoHeightIsNotPainted()
+        ' As the main window minimized: its client area has no height when it paints.
+        Using h As New Harness, oShrunk As New Panel With {.Width = 100, .Height = 0}
+            h.Form.DrawGradient(Color.CornflowerBlue, Color.White, oShrunk)
+        End Using
+    End Sub
+
 End Class
