@@ -73,7 +73,7 @@ Partial Public Class Form1
                 UserDGV1_SearchFolders.DataGridView1.Rows.Add(sFiles(i))
             Next
 
-            txtSelectFiles_SearchFoldersTab.Text = Base.clsUtil.Path_FixTrailingSeparator(New System.IO.FileInfo(sFiles(0)).FullName, "")
+            txtSelectFiles_SearchFoldersTab.Text = Base.clsUtil.Path_FixTrailingSeparator(New System.IO.FileInfo(sFiles(0)).DirectoryName, "")
         End If
 
 
