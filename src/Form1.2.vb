@@ -69,6 +69,8 @@ Partial Public Class Form1
 
         ' ShowDialog is modal, so this handler returns only after the dialog closes.
         f.ShowDialog()
+        ' A form shown with ShowDialog is not disposed when it closes, so it is disposed here.
+        f.Dispose()
 
 
     End Sub
