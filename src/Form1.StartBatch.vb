@@ -562,8 +562,8 @@ Partial Public Class Form1
 
     Private Sub btnSelectExcelFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSelectExcelFile.Click
 
-        ' Any result other than 1 is treated as Excel not running.
-        If m_cExcel.ConnectToExcel(True, True, True, True) <> 1 Then
+        ' Any result other than SUCCEEDED is treated as Excel not running.
+        If m_cExcel.ConnectToExcel(True, True, True, True) <> clsExcel._eRetVal.SUCCEEDED Then
             MsgBox("Excel is not running! Open an Excel file and try again.")
             Exit Sub
         End If
@@ -621,7 +621,7 @@ Partial Public Class Form1
         sFileName = Mid(sFileName, InStrRev(sFileName, "\") + 1)
 
         ' Every early exit returns Nothing, which the caller checks before using the table.
-        If m_cExcel.ConnectToExcel(True, True, True, True) <> 1 Then
+        If m_cExcel.ConnectToExcel(True, True, True, True) <> clsExcel._eRetVal.SUCCEEDED Then
             MsgBox("Excel is not running! Open an Excel file and try again.")
             Exit Function
         End If
