@@ -168,12 +168,10 @@ Partial Public Class Form1
             ' With a three-letter extension such as "*.dgn", GetFiles also matches longer
             ' extensions that begin with those letters.
             FileList = System.IO.Directory.GetFiles(sPath, strPattern)
-            Dim oFileInfoEx As Base.clsFileInfoEx = Nothing
 
             For Each stringFile In FileList
 
-                oFileInfoEx = New Base.clsFileInfoEx(stringFile)
-                FileInfo = oFileInfoEx.FileInfo
+                FileInfo = New Base.clsFileInfoEx(stringFile).FileInfo
 
                 ' The array grows by one element per file, and ReDim Preserve copies it each time.
                 ' The new path always goes in the last slot.

@@ -229,13 +229,11 @@ Partial Public Class Form1
         end if
 
         'check that MicroStation is running
-        Dim iMicrostationRunning As Integer
         ' The MicroStation check is skipped only for Zip with a file list. Print and Convert
         ' always need a running "ustation" process, and so does Zip when the source is Active
         ' Document. IsProcessRunning is treated as a count, so anything below 1 means not running.
         If Not (Me.TabPrintConvertZip.SelectedTab.Text = "Zip" And Not (Me.TabFileSelection.SelectedTab.Text = "Active Document")) Then
-            iMicrostationRunning = m_cBatch.IsProcessRunning("ustation")
-            If iMicrostationRunning < 1 Then
+            If m_cBatch.IsProcessRunning("ustation") < 1 Then
                 MsgBox("Please start MicroStation then try again!")
                 Exit Sub
             End If
@@ -311,8 +309,7 @@ Partial Public Class Form1
                 Exit Sub
             End If
 
-            Dim tab As DataTable = Nothing
-            tab = ReadCellsFromExcelFile()
+            Dim tab As DataTable = ReadCellsFromExcelFile()
 
             If tab Is Nothing Then
                 Exit Sub
@@ -604,7 +601,6 @@ Partial Public Class Form1
         DR = Me.FolderBrowserDialog1.ShowDialog()
 
         If DR = Windows.Forms.DialogResult.OK Then
-            Me.txtUseFolderListTab.Text = Me.FolderBrowserDialog1.SelectedPath
             Me.txtUseFolderListTab.Text = clsUtil.Path_FixTrailingSeparator(Me.FolderBrowserDialog1.SelectedPath, "")
         End If
 
