@@ -141,7 +141,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub RecursiveSearch(ByVal sPath As String, ByVal strPattern As String, ByRef m_sAllFileNames() As String)
+    Private Sub RecursiveSearch(ByVal sPath As String, ByVal strPattern As String, ByRef sAllFileNames() As String)
 
         ' Enter a folder. Retrieve the Subfolders and the Files.
 
@@ -175,8 +175,8 @@ Partial Public Class Form1
 
                 ' The array grows by one element per file, and ReDim Preserve copies it each time.
                 ' The new path always goes in the last slot.
-                ReDim Preserve m_sAllFileNames(m_sAllFileNames.Length)
-                m_sAllFileNames(m_sAllFileNames.Length - 1) = FileInfo.DirectoryName & "\" & FileInfo.Name
+                ReDim Preserve sAllFileNames(sAllFileNames.Length)
+                sAllFileNames(sAllFileNames.Length - 1) = FileInfo.DirectoryName & "\" & FileInfo.Name
 
             Next
 
@@ -184,7 +184,7 @@ Partial Public Class Form1
             ' deep the remaining folders are searched.
             If chkUseSubFolders.CheckState = CheckState.Checked Then
                 For Each stringDirectory In subDirectoryEntries
-                    RecursiveSearch(stringDirectory, strPattern, m_sAllFileNames)
+                    RecursiveSearch(stringDirectory, strPattern, sAllFileNames)
                 Next
             End If
 
