@@ -427,7 +427,7 @@ Partial Public Class Form1
         Surface.Dispose()
     End Sub
 
-    Private Sub GradientsSample_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub Form1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' The sender here is the form itself, so the gradient fills the form's display rectangle.
         DrawGradient(Color.CornflowerBlue, Color.White, sender)
     End Sub
