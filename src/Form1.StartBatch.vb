@@ -63,18 +63,18 @@ Partial Public Class Form1
             dgvCellStyle1.Font = UserDGV_DragDrop.DataGridView1.Font
 
             'Files drop down
-            Dim dvgColumn11 As New DataGridViewLinkColumn
-            dvgColumn11.DataPropertyName = "Path and File Name"
-            dvgColumn11.Name = "Path and File Name"
-            dvgColumn11.HeaderText = "Path and File Name"
-            dvgColumn11.SortMode = DataGridViewColumnSortMode.Automatic
-            dvgColumn11.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+            Dim dgvColumnDragDrop As New DataGridViewLinkColumn
+            dgvColumnDragDrop.DataPropertyName = "Path and File Name"
+            dgvColumnDragDrop.Name = "Path and File Name"
+            dgvColumnDragDrop.HeaderText = "Path and File Name"
+            dgvColumnDragDrop.SortMode = DataGridViewColumnSortMode.Automatic
+            dgvColumnDragDrop.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
 
-            UserDGV_DragDrop.DataGridView1.Columns.Add(dvgColumn11)
+            UserDGV_DragDrop.DataGridView1.Columns.Add(dgvColumnDragDrop)
             ' With AutoGenerateColumns off, a bound table shows only the added column, matched
             ' through DataPropertyName.
             UserDGV_DragDrop.DataGridView1.AutoGenerateColumns = False
-            dvgColumn11.Width = 780
+            dgvColumnDragDrop.Width = 780
 
             UserDGV_DragDrop.DataGridView1.DefaultCellStyle = dgvCellStyle1
             UserDGV_DragDrop.DataGridView1.AllowDrop = True
@@ -82,16 +82,16 @@ Partial Public Class Form1
             UserDGV_DragDrop.DataGridView1.SelectionMode = DataGridViewSelectionMode.FullRowSelect
 
             'for search folders selection
-            Dim dvgColumn14 As New DataGridViewLinkColumn
-            dvgColumn14.DataPropertyName = "Path and File Name"
-            dvgColumn14.Name = "Path and File Name"
-            dvgColumn14.HeaderText = "Path and File Name"
-            dvgColumn14.SortMode = DataGridViewColumnSortMode.Automatic
-            dvgColumn14.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+            Dim dgvColumnSearchFolders As New DataGridViewLinkColumn
+            dgvColumnSearchFolders.DataPropertyName = "Path and File Name"
+            dgvColumnSearchFolders.Name = "Path and File Name"
+            dgvColumnSearchFolders.HeaderText = "Path and File Name"
+            dgvColumnSearchFolders.SortMode = DataGridViewColumnSortMode.Automatic
+            dgvColumnSearchFolders.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
 
-            UserDGV1_SearchFolders.DataGridView1.Columns.Add(dvgColumn14)
+            UserDGV1_SearchFolders.DataGridView1.Columns.Add(dgvColumnSearchFolders)
             UserDGV1_SearchFolders.DataGridView1.AutoGenerateColumns = False
-            dvgColumn14.Width = 780
+            dgvColumnSearchFolders.Width = 780
 
             UserDGV1_SearchFolders.DataGridView1.DefaultCellStyle = dgvCellStyle1
             UserDGV1_SearchFolders.DataGridView1.AllowUserToAddRows = False
